@@ -1,0 +1,1175 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Text;
+using System.IO.Compression;
+using System.Xml;
+using System.Security.Cryptography.Xml;
+using System.Security.Cryptography;
+using System.Security.Cryptography.X509Certificates;
+
+namespace SelviLin.Utilities.Cryptographic
+{
+    public class CryptographicEngine
+    {
+        private StreamWriter _sw;
+        private StreamWriter LOGGER
+        {
+            get
+            {
+                try
+                {
+                    if (_sw == null)
+                    {
+                        _sw = new StreamWriter(string.Format(@"c:\temp\selvilin.util.cryptoEngine.log"));
+                        _sw.AutoFlush = true;
+                    }
+                    return _sw;
+                }
+                catch
+                {
+                    return null;
+                }
+            }
+        }
+
+
+        #region PUBLIC MEMBERS
+
+        public string ListMyCertificates(bool requirePrivateKey, bool requireHardwareBased)
+        {
+            try
+            {
+                string r = string.Empty;
+
+                bool mustHavePrivateKey = requirePrivateKey;
+                bool mustBeHardwareBased = requireHardwareBased;
+
+                X509Store store = new X509Store(StoreLocation.CurrentUser);
+                store.Open(OpenFlags.ReadOnly);
+                foreach (X509Certificate2 cert in store.Certificates)
+                {
+
+                    try
+                    {
+                        bool hasPrivateKey = cert.HasPrivateKey;
+                        if (mustHavePrivateKey && !hasPrivateKey) continue;
+
+                        bool hardwareBased = hasPrivateKey && ((cert.PrivateKey as ICspAsymmetricAlgorithm).CspKeyContainerInfo.HardwareDevice);
+                        if (mustBeHardwareBased && !hardwareBased) continue;
+
+                        string base64 = Convert.ToBase64String(cert.GetRawCertData());
+
+                        r += string.Format(";{0}", base64);
+                    }
+                    catch { }
+                }
+                if (!string.IsNullOrEmpty(r)) r = r.Substring(1);
+                store.Close();
+
+                return r;
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+
+        }
+        public string SignContentAsXML(string content, string certificateBase64)
+        {
+            string content_ = string.Empty;
+
+            string maskedCertificateBase64 = string.Empty;
+
+            content_ = content;
+            maskedCertificateBase64 = certificateBase64;
+
+            string format = "n/a";
+
+            try
+            {
+                XmlDocument xdr = SignAsXML(content_, maskedCertificateBase64, format);
+                return (xdr != null) ? xdr.DocumentElement.OuterXml : string.Empty;
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                return string.Empty;
+            }
+        }
+        public string EnvelopeContentAsXML(string content, string certificateBase64) 
+        {
+            string content_ = string.Empty;
+
+            string maskedCertificateBase64 = string.Empty;
+
+            content_ = content;
+            maskedCertificateBase64 = certificateBase64;
+            
+            try
+            {
+                XmlDocument xdr = EnvelopeAsXML(content_, maskedCertificateBase64);
+                return (xdr != null) ? xdr.DocumentElement.OuterXml : string.Empty;
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                return string.Empty;
+            }
+        }
+
+        public string PrepareTextAsXMLString(
+                            string content,
+                            bool sign, bool compress, bool encrypt,
+                            string signerCertificate, string recipientCertificate)
+        {
+            string r = string.Empty;
+
+            string content_ = string.Empty;
+            string signerCertificate_ = string.Empty;
+            string recipientCertificate_ = string.Empty;
+
+
+            content_ = content;
+            bool sign_ = sign;
+            bool compress_ = compress;
+            bool encrypt_ = encrypt;
+            signerCertificate_ = signerCertificate;
+            recipientCertificate_ = recipientCertificate;
+            string format_ = "text";
+
+            try
+            {
+                XmlDocument xdr = PrepareAsXML(content_, sign_, signerCertificate_, compress_, encrypt_, recipientCertificate_, format_);
+                if (xdr != null) r = xdr.OuterXml;
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+            return r;
+        }
+        public string PrepareXMLFileAsXMLString(
+                            string filenameInput,
+                            bool sign, bool compress, bool encrypt,
+                            string signerCertificate, string recipientCertificate)
+        {
+            string r = string.Empty;
+
+            string filenameInput_ = string.Empty;
+            string signerCertificate_ = string.Empty;
+            string recipientCertificate_ = string.Empty;
+
+
+            filenameInput_ = filenameInput;
+            bool sign_ = sign;
+            bool compress_ = compress;
+            bool encrypt_ = encrypt;
+            signerCertificate_ = signerCertificate;
+            recipientCertificate_ = recipientCertificate;
+            string format_ = "xml";
+
+            try
+            {
+                StreamReader sr = new StreamReader(filenameInput_);
+                string r1 = sr.ReadToEnd();
+                sr.Close();
+
+                XmlDocument xdr = PrepareAsXML(r1, sign_, signerCertificate_, compress_, encrypt_, recipientCertificate_, format_);
+                if (xdr != null) r = xdr.OuterXml;
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+            return r;
+        }
+        public string PrepareBinaryFileAsXMLString(
+                            string filenameInput,
+                            bool sign, bool compress, bool encrypt,
+                            string signerCertificate, string recipientCertificate)
+        {
+            string r = string.Empty;
+
+            string filenameInput_ = string.Empty;
+            string signerCertificate_ = string.Empty;
+            string recipientCertificate_ = string.Empty;
+
+
+            filenameInput_ = filenameInput;
+            bool sign_ = sign;
+            bool compress_ = compress;
+            bool encrypt_ = encrypt;
+            signerCertificate_ = signerCertificate;
+            recipientCertificate_ = recipientCertificate;
+            string format_ = "binary";
+
+            try
+            {
+                Stream s = File.OpenRead(filenameInput_);
+                byte[] content = new byte[s.Length];
+                s.Read(content, 0, (int)s.Length);
+                s.Close();
+
+                XmlDocument xdr = PrepareAsXML(
+                                        Convert.ToBase64String(content),
+                                        sign_, signerCertificate_, compress_, encrypt_, recipientCertificate_, format_);
+                if (xdr != null) r = xdr.OuterXml;
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+            return r;
+        }
+        public string PrepareBinaryFileAsXMLFile(
+                            string filenameInput, string filenameOutput,
+                            bool sign, bool compress, bool encrypt,
+                            string signerCertificate, string recipientCertificate)
+        {
+            string r = string.Empty;
+
+            string filenameInput_ = string.Empty;
+            string filenameOutput_ = string.Empty;
+            string signerCertificate_ = string.Empty;
+            string recipientCertificate_ = string.Empty;
+
+
+            filenameInput_ = filenameInput;
+            filenameOutput_ = filenameOutput;
+            bool sign_ = sign;
+            bool compress_ = compress;
+            bool encrypt_ = encrypt;
+            signerCertificate_ = signerCertificate;
+            recipientCertificate_ = recipientCertificate;
+            string format_ = "binary";
+
+            try
+            {
+                Stream s = File.OpenRead(filenameInput_);
+                byte[] content = new byte[s.Length];
+                s.Read(content, 0, (int)s.Length);
+                s.Close();
+
+                XmlDocument xdr = PrepareAsXML(
+                                        Convert.ToBase64String(content),
+                                        sign_, signerCertificate_, compress_, encrypt_, recipientCertificate_, format_);
+
+                if (xdr != null) xdr.Save(filenameOutput_);
+                if (xdr != null) r = "success";
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+            return r;
+        }
+
+        protected string PrepareFileAsXmlFile(
+                            string filenameInput, FileFormat format, string filenameOutput,
+                            bool sign, bool compress, bool encrypt,
+                            string signerCertificate, string recipientCertificate)
+        {
+            string r = string.Empty;
+
+            string filenameInput_ = string.Empty;
+            string filenameOutput_ = string.Empty;
+            string signerCertificate_ = string.Empty;
+            string recipientCertificate_ = string.Empty;
+
+            filenameInput_ = filenameInput;
+            filenameOutput_ = filenameOutput;
+            bool sign_ = sign;
+            bool compress_ = compress;
+            bool encrypt_ = encrypt;
+            signerCertificate_ = signerCertificate;
+            recipientCertificate_ = recipientCertificate;
+            FileFormat formatCode_ = format;
+
+            try
+            {
+                Stream s = File.OpenRead(filenameInput_);
+                byte[] content = new byte[s.Length];
+                s.Read(content, 0, (int)s.Length);
+                s.Close();
+
+                string payload = string.Empty;
+                string formatLabel = string.Empty;
+                switch (formatCode_)
+                {
+                    case FileFormat.XML:
+                        payload = Encoding.UTF8.GetString(content);
+                        formatLabel = "xml";
+                        break;
+                    case FileFormat.TEXT:
+                        payload = Encoding.UTF8.GetString(content);
+                        formatLabel = "text";
+                        break;
+                    case FileFormat.BINARY:
+                        payload = Convert.ToBase64String(content);
+                        formatLabel = "binary";
+                        break;
+                    default:
+                        payload = Convert.ToBase64String(content);
+                        formatLabel = "n/a";
+                        break;
+                }
+
+                XmlDocument xdr = PrepareAsXML(
+                                           payload,
+                                           sign_, signerCertificate_, compress_, encrypt_, recipientCertificate_, formatLabel);
+
+                if (xdr != null) xdr.Save(filenameOutput_);
+                if (xdr != null) r = "success";
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+            return r;
+        }
+        public int ReversePreparation(string filenameInput, string filenameOutput)
+        {
+            FileStream f = null;
+
+            try
+            {
+                ProcessingResult pr = ReversePreparedFile(filenameInput);
+                if (pr.IS_CORRUPTED) throw new ApplicationException(string.Format("Processing the input : FAIL. (Reason = {0}).", pr.REMARK), pr.INNER_EXCEPTION);
+
+                byte[] content = pr.CONTENT;
+
+                f = File.OpenWrite(filenameOutput);
+                f.Write(content, 0, content.Length);
+                f.Close();
+
+                return 0;
+            }
+            catch (Exception ex)
+            {
+                if (f != null) f.Close();
+                throw ex;
+            }
+        }
+        public ProcessingResult ReversePreparedFile(string filenameInput)
+        {
+            try
+            {
+                FileStream f = File.OpenRead(filenameInput);
+                byte[] content = new byte[f.Length];
+                f.Read(content, 0, (int)f.Length);
+                f.Close();
+
+                return ReversePreparedBinary(content);
+            }
+            catch
+            {
+                throw;
+            }
+        }
+        public ProcessingResult ReversePreparedBinary(byte[] content)
+        {
+            ProcessingResult r = null;
+
+            string xml = string.Empty;
+            byte[] content_ = content;
+
+            XmlDocument xdInput;
+
+            try
+            {
+                xml = Encoding.UTF8.GetString(content_);
+                xdInput = new XmlDocument();
+                xdInput.XmlResolver = null;
+                xdInput.LoadXml(xml);
+            }
+            catch
+            {
+                throw;
+            }
+
+            try
+            {
+                r = fnExtractContent(xdInput.DocumentElement.OuterXml);
+            }
+            catch { }
+
+            return r;
+        }
+        #endregion
+
+        #region SERVICE
+        protected bool VerifySignatureXML(string content)
+        {
+            string content_ = content;
+
+            try
+            {
+                XmlDocument doc = new XmlDocument();
+                doc.LoadXml(content_);
+
+                SignedXml signedXml = new SignedXml(doc);
+                XmlElement nodeSignature = (doc.GetElementsByTagName("Signature")[0] as XmlElement);
+
+                signedXml.LoadXml(nodeSignature);
+
+                return signedXml.CheckSignature();
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        protected string fnGetSignerCertificateAsBase64(string content)
+        {
+            string r = string.Empty;
+            string content_ = content;
+
+            XmlDocument xdc = new XmlDocument();
+            xdc.LoadXml(content_);
+
+            try
+            {
+                xdc.LoadXml(content_);
+
+                r = xdc.GetElementsByTagName("X509Certificate")[0].InnerXml;
+
+            }
+            catch { }
+
+            return r;
+        }
+        protected XmlDocument SignXML(string contentXMLFriendly, string signerCertificate, string format)
+        {
+            string content_ = string.Empty;
+
+            string signerCertificate_ = string.Empty;
+            string format_ = string.Empty;
+
+            content_ = contentXMLFriendly;
+            signerCertificate_ = signerCertificate;
+            format_ = (!string.IsNullOrEmpty(format)) ? format : "n/a";
+
+            XmlDocument xd = new XmlDocument();
+            string content = string.Empty;
+            try
+            {
+                content = string.Format(@"<container sign='true' format='{1}'><payload>{0}</payload></container>", content_, format_);
+                xd.LoadXml(content);
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+            try
+            {
+                SignedXml signedXml = new SignedXml(xd);
+
+                Reference reference = new Reference();
+                reference.Uri = string.Empty;
+
+                XmlDsigEnvelopedSignatureTransform env = new XmlDsigEnvelopedSignatureTransform();
+                reference.AddTransform(env);
+                signedXml.AddReference(reference);
+
+                X509Certificate2 certificate = SelectFromStoreByBase64(signerCertificate_);
+                AsymmetricAlgorithm key = certificate.PrivateKey;
+
+
+                signedXml.SigningKey = key;
+
+                KeyInfo keyInfo = new KeyInfo();
+                KeyInfoX509Data keyData = new KeyInfoX509Data(certificate.RawData);
+                keyInfo.AddClause(keyData);
+
+                signedXml.KeyInfo = keyInfo;
+
+
+
+                signedXml.ComputeSignature();
+
+                XmlElement xdr = signedXml.GetXml();
+                xd.DocumentElement.AppendChild(xd.ImportNode(xdr, true));
+
+                if (xd.FirstChild is XmlDeclaration) xd.RemoveChild(xd.FirstChild);
+
+                return xd;
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        protected XmlDocument SignAsXML(byte[] content, string signerCertificate, string format)
+        {
+            string signerCertificate_ = string.Empty;
+            string format_ = string.Empty;
+
+            byte[] content_ = content;
+
+            signerCertificate_ = signerCertificate;
+            format_ = (!string.IsNullOrEmpty(format)) ? format : "binary";
+
+            try
+            {
+                return SignXML(Convert.ToBase64String(content_), signerCertificate_, format_);
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        protected XmlDocument SignAsXML(string content, string signerCertificate, string format)
+        {
+            bool isXML = false;
+
+            string content_ = string.Empty;
+            string signerCertificate_ = string.Empty;
+            string format_ = string.Empty;
+
+            content_ = content;
+            signerCertificate_ = signerCertificate;
+            format_ = (!string.IsNullOrEmpty(format)) ? format : "text";
+
+            try
+            {
+                try
+                {
+                    XmlDocument xd1 = new XmlDocument();
+                    xd1.LoadXml(string.Format("<c>{0}</c>", content));
+                    isXML = true;
+                }
+                catch { }
+
+                XmlDocument r1;
+                if (!isXML)
+                {
+                    byte[] a = Encoding.UTF8.GetBytes(content_);
+                    string fu8 = "text/utf8";
+                    r1 = SignAsXML(a, signerCertificate_, fu8);
+                }
+                else
+                {
+                    if (format_ != "xml" && format_ != "binary") format_ = "text/xml";
+                    r1 = SignXML(content_, signerCertificate_, format_);
+                }
+
+                return r1;
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        protected XmlDocument SignAsXML(XmlDocument xdContent, string signerCertificate, string format)
+        {
+            XmlDocument xdContent_ = xdContent;
+            string signerCertificate_ = signerCertificate;
+            string format_ = (!string.IsNullOrEmpty(format)) ? format : "xml";
+
+            if (xdContent == null) throw new ApplicationException("Could not sign an empty XML.");
+
+            try
+            {
+                if (xdContent_.FirstChild is XmlDeclaration) xdContent_.RemoveChild(xdContent.FirstChild);
+                return SignXML(xdContent_.OuterXml, signerCertificate_, format_);
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+
+        protected byte[] Compress(byte[] content)
+        {
+            byte[] content_ = content;
+            try
+            {
+                Stream s = new MemoryStream(content_);
+                Stream r = new MemoryStream();
+
+                GZipStream gzs = new GZipStream(r, CompressionMode.Compress);
+                s.CopyTo(gzs);
+                gzs.Close();
+
+                return ((MemoryStream)r).ToArray();
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        protected byte[] DeCompress(byte[] content)
+        {
+            byte[] content_ = content;
+
+            try
+            {
+                Stream s = new MemoryStream(content_);
+                Stream r = new MemoryStream();
+                GZipStream gzs = new GZipStream(s, CompressionMode.Decompress);
+                gzs.CopyTo(r);
+
+                return ((MemoryStream)r).ToArray();
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        protected XmlDocument UnEnvelopeXML(string content)
+        {
+            string content_ = content;
+
+            try
+            {
+                XmlDocument xmlDoc = new XmlDocument();
+                xmlDoc.LoadXml(content_);
+
+                EncryptedXml encXml = new EncryptedXml(xmlDoc);
+                encXml.DecryptDocument();
+
+                return xmlDoc;
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        protected string fnGetRecipientCertificateAsBase64(string content)
+        {
+            string r = string.Empty;
+            string content_ = content;
+
+            XmlDocument xdc = new XmlDocument();
+
+            try
+            {
+                xdc.LoadXml(content_);
+
+                r = xdc.GetElementsByTagName("X509Certificate")[0].InnerXml;
+
+            }
+            catch { }
+
+            return r;
+        }
+        protected XmlDocument EnvelopeXML(string contentXMLFriendly, string recipientCertificate)
+        {
+            string contentXMLFriendly_ = string.Empty;
+            string recipientCertificate_ = string.Empty;
+
+            contentXMLFriendly_ = contentXMLFriendly;
+            recipientCertificate_ = recipientCertificate;
+
+            string EncryptedDataXMLType = "http://www.w3.org/2001/04/xmlenc#Element";
+            string EncryptedDataMethod = "http://www.w3.org/2001/04/xmlenc#aes256-cbc"; // AES-256 CBC
+            string EncryptedKeyMethod = "http://www.w3.org/2001/04/xmlenc#rsa-1_5"; // RSA Encryption Version 1.5
+            string EncryptedXMLIdType = "encrypted-data";
+
+            byte[] x509CertificateRaw;
+            X509Certificate2 x509Certificate;
+
+            try
+            {
+                x509CertificateRaw = Convert.FromBase64String(recipientCertificate_);
+                x509Certificate = new X509Certificate2(x509CertificateRaw);
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+
+            try
+            {
+                RSACryptoServiceProvider publicKey = (x509Certificate.PublicKey.Key as RSACryptoServiceProvider);
+                XmlDocument xd = new XmlDocument();
+                //Create the XML File
+                string content = string.Format(@"<container encrypt='true'><payload>{0}</payload></container>", contentXMLFriendly_);
+                xd.PreserveWhitespace = true;
+                xd.LoadXml(content);
+
+                XmlElement element = (xd.GetElementsByTagName("payload")[0] as XmlElement);
+                if (element == null) throw new ApplicationException("Invalid structure. Element 'payload' was missing.");
+
+                //Encrypt the "Payload" element with a randomly generated AES-256 Key which i'll encrypt afterwards...
+
+                SymmetricAlgorithm sessionKey = new RijndaelManaged();
+                sessionKey.KeySize = 256;
+
+                //Encrypt the AES-256 Key with a public RSA Key
+                byte[] encryptedSessionKeyBag = EncryptedXml.EncryptKey(sessionKey.Key, publicKey, false);
+
+                // Just encrypt the "Payload" element
+                byte[] encryptedContentBag = new EncryptedXml().EncryptData(element, sessionKey, false);
+
+                //Create a new EncryptedData object
+                EncryptedData encData = new EncryptedData();
+                encData.Type = EncryptedDataXMLType;
+                encData.Id = EncryptedXMLIdType;
+
+                //Set the encryption method that was used to encrypt CipherData. In this case, that is AES-256 CBC.
+                encData.EncryptionMethod = new EncryptionMethod(EncryptedDataMethod);
+
+                //Create a new EncryptedKey that will contain the random session key  
+                EncryptedKey encKey = new EncryptedKey();
+
+                //Set the encrypted session key
+                encKey.CipherData = new CipherData(encryptedSessionKeyBag);
+
+                //Set the encryption method used
+                encKey.EncryptionMethod = new EncryptionMethod(EncryptedKeyMethod);
+
+                //Create a data reference pointing to the Id of the EncryptedData object to which this EncryptedKey relates
+                //set through the Uri property
+                DataReference dataReference = new DataReference();
+                dataReference.Uri = "#" + EncryptedXMLIdType;
+
+                //Add the DataReference to our EncryptedKey
+                encKey.AddReference(dataReference);
+
+                //Create a KeyInfo using the recipient's certificate
+                KeyInfoX509Data keyInfoX509Data = new KeyInfoX509Data(x509CertificateRaw);
+
+                //and add it to the KeyInfo of the EncryptedKey                
+                encKey.KeyInfo.AddClause(keyInfoX509Data);
+
+                //Create a KeyInfoEncrypted to add it to the KeyInfo of the EncryptedData Element
+                KeyInfoEncryptedKey keyInfo_EncryptedKey = new KeyInfoEncryptedKey(encKey);  //containing the EncryptedKey we previously created
+
+                //Add the EncryptedKey to the EncryptedData KeyInfo                
+                encData.KeyInfo.AddClause(keyInfo_EncryptedKey);
+
+                encData.CipherData.CipherValue = encryptedContentBag;
+
+
+                //Replace the Payload element with the EncryptedData element that contains the Encrypted Payload content
+                EncryptedXml.ReplaceElement(element, encData, false);
+
+                return xd;
+
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        protected XmlDocument EnvelopeAsXML(byte[] content, string recipientCertificate)
+        {
+            byte[] content_ = content;
+            string recipientCertificate_ = recipientCertificate;
+
+            try
+            {
+                return EnvelopeXML(Convert.ToBase64String(content_), recipientCertificate_);
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        protected XmlDocument EnvelopeAsXML(string content, string recipientCertificate)
+        {
+            bool isXML = false;
+
+            string content_ = string.Empty;
+            string recipientCertificate_ = string.Empty;
+
+            content_ = content;
+            recipientCertificate_ = recipientCertificate;
+            try
+            {
+                try
+                {
+                    XmlDocument xd1 = new XmlDocument();
+                    xd1.LoadXml(string.Format("<c>{0}</c>", content));
+                    isXML = true;
+                }
+                catch { }
+
+                return (isXML) ? EnvelopeXML(content_, recipientCertificate_) : EnvelopeAsXML(Encoding.UTF8.GetBytes(content_), recipientCertificate_);
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        protected XmlDocument EnvelopeAsXML(XmlDocument xdContent, string recipientCertificate)
+        {
+            XmlDocument xdContent_ = xdContent;
+            string recipientCertificate_ = recipientCertificate;
+
+            if (xdContent == null) throw new ApplicationException("Could not envelope an empty XML.");
+
+            try
+            {
+                if (xdContent_.FirstChild is XmlDeclaration) xdContent_.RemoveChild(xdContent.FirstChild);
+                return EnvelopeXML(xdContent_.OuterXml, recipientCertificate_);
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        protected X509Certificate2 SelectFromStoreByBase64(string certificateBase64)
+        {
+            X509Certificate2 certificate = null;
+
+            string certificateBase64_ = certificateBase64;
+
+            if (string.IsNullOrEmpty(certificateBase64_)) return certificate;
+
+            try
+            {
+                X509Certificate2 c = new X509Certificate2(Convert.FromBase64String(certificateBase64_));
+
+                return SelectFromStoreByThumbprint(c.Thumbprint);
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        protected X509Certificate2 SelectFromStoreByThumbprint(string thumbprint)
+        {
+            X509Certificate2 certificate = null;
+            X509Certificate2 r = null;
+            string thumbprint_ = thumbprint;
+
+            if (string.IsNullOrEmpty(thumbprint_)) return certificate;
+            try
+            {
+                X509Store store = new X509Store(StoreLocation.CurrentUser);
+                store.Open(OpenFlags.ReadOnly);
+                foreach (X509Certificate2 i in store.Certificates)
+                {
+                    if (i.Thumbprint == thumbprint_)
+                    {
+                        r = i;
+                        break;
+                    }
+                }
+                return r;
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+        }
+        #endregion
+        #region INTERNAL SERVICE
+        private void LogException(Exception ex)
+        {
+            try
+            {
+                if (ex != null)
+                {
+                    LOGGER.WriteLine("{0:yyyy/MM/dd HH:mm:ss.fff} (UTC) - {1}", DateTime.UtcNow, ex.Message);
+                    LOGGER.WriteLine(@"================================     DETAIL     ================================");
+                    LOGGER.WriteLine("\t{0}", ex.ToString().Replace(Environment.NewLine, Environment.NewLine + "\t"));
+                    LOGGER.WriteLine(@"================================================================================");
+                }
+                LOGGER.Flush();
+            }
+            catch { }
+        }
+
+        protected XmlDocument PrepareAsXML(
+                                   string content,
+                                   bool sign, string signerCertificate,
+                                   bool compress,
+                                   bool encrypt, string recipientCertificate,
+                                   string format)
+        {
+            string content_ = string.Empty;
+            string signerCertificate_ = string.Empty;
+            string recipientCertificate_ = string.Empty;
+            string format_ = string.Empty;
+
+            content_ = content;
+            bool sign_ = sign;
+            bool compress_ = compress;
+            bool encrypt_ = encrypt;
+            signerCertificate_ = signerCertificate;
+            recipientCertificate_ = recipientCertificate;
+            format_ = (!string.IsNullOrEmpty(format)) ? format : "n/a";
+
+            try
+            {
+                byte[] uncompressedContent = System.Text.Encoding.UTF8.GetBytes((!sign_)
+                                                        ? string.Format(@"<container sign='false' format='{1}'><payload>{0}</payload></container>", content_, format_)
+                                                        : SignAsXML(content_, signerCertificate_, format_).OuterXml);
+
+                byte[] finalBinaryContent = (!compress_) ? uncompressedContent : Compress(uncompressedContent);
+                XmlDocument xd = null;
+                if (encrypt_)
+                {
+                    xd = EnvelopeAsXML(finalBinaryContent, recipientCertificate_);
+                }
+                else
+                {
+
+
+                    string containerXml = string.Empty;
+                    XmlDocument xnotenc = new XmlDocument();
+                    containerXml = string.Format(@"<container encrypt='false'><payload>{0}</payload></container>", Convert.ToBase64String(finalBinaryContent));
+                    xnotenc.LoadXml(containerXml);
+
+                    xd = xnotenc;
+                }
+
+
+                XmlElement xde = xd.DocumentElement;
+
+                string l2 = "compress";
+                string v2 = compress_.ToString().ToLower();
+
+                if (xde.Attributes[l2] != null)
+                {
+                    xde.Attributes[l2].Value = v2;
+                }
+                else
+                {
+                    XmlAttribute xa = xd.CreateAttribute(l2);
+                    xa.Value = v2;
+                    xde.Attributes.Append(xa);
+                }
+
+                string l3 = "sign";
+                string v3 = sign_.ToString().ToLower();
+
+                if (xde.Attributes[l3] != null)
+                {
+                    xde.Attributes[l3].Value = v3;
+                }
+                else
+                {
+                    XmlAttribute xa = xd.CreateAttribute(l3);
+                    xa.Value = v3;
+                    xde.Attributes.Append(xa);
+                }
+
+
+                return xd;
+
+            }
+            catch (Exception ex)
+            {
+                LogException(ex);
+                throw;
+            }
+
+
+        }
+        protected ProcessingResult fnExtractContent(string content)
+        {
+            string content_ = content;
+
+            XmlDocument xdRaw;
+            bool isEnveloped = false;
+            bool isCompressed = false;
+            bool isSigned = false;
+            try
+            {
+                xdRaw = new XmlDocument();
+                xdRaw.XmlResolver = null;
+                xdRaw.LoadXml(content_);
+                isEnveloped = bool.Parse(xdRaw.DocumentElement.Attributes["encrypt"].Value);
+                isCompressed = bool.Parse(xdRaw.DocumentElement.Attributes["compress"].Value);
+                isSigned = bool.Parse(xdRaw.DocumentElement.Attributes["sign"].Value);
+            }
+            catch (Exception ex)
+            {
+                throw new ArgumentException("Invalid Content", "content", ex);
+            }
+
+            ProcessingResult rst = new ProcessingResult();
+            rst.IS_CORRUPTED = false;
+            rst.REMARK = string.Empty;
+
+
+            ProcessingMetadata md = new ProcessingMetadata();
+            md.IS_ENVELOPED = false;
+            md.IS_COMPRESSED = false;
+            md.IS_SIGNED = false;
+
+            rst.METADATA = md;
+
+            try
+            {
+                XmlDocument xd;
+                if (isEnveloped)
+                {
+                    string subContent = xdRaw.DocumentElement.OuterXml;
+                    xd = UnEnvelopeXML(subContent);
+                    md.RECIPIENT_CERTIFICATE = fnGetRecipientCertificateAsBase64(subContent);
+                    md.IS_ENVELOPED = true;
+                }
+                else xd = xdRaw;
+
+                byte[] contentRaw = System.Convert.FromBase64String(fnGetPayload(xd));
+
+                byte[] decompressedContentRaw;
+                if (isCompressed)
+                {
+                    decompressedContentRaw = DeCompress(contentRaw);
+                    md.IS_COMPRESSED = true;
+                }
+                else decompressedContentRaw = contentRaw;
+
+
+                string xml = System.Text.Encoding.UTF8.GetString(decompressedContentRaw);
+                string subXML = string.Empty;
+                XmlDocument xd1 = new XmlDocument();
+                xd1.XmlResolver = null;
+                xd1.LoadXml(xml);
+                bool xsigned = bool.Parse(xd1.DocumentElement.Attributes["sign"].Value);
+                string format = xd1.DocumentElement.Attributes["format"].Value;
+
+                md.FILE_FORMAT = format;
+
+                if (isSigned)
+                {
+                    subXML = xd1.DocumentElement.OuterXml;
+                    if (!VerifySignatureXML(subXML)) throw new ApplicationException("The signature could not be verified.");
+                    md.SIGNER_CERTIFICATE = fnGetSignerCertificateAsBase64(subXML);
+                    md.IS_SIGNED = true;
+                }
+
+                string payload = fnGetPayload(xd1);
+
+                byte[] contentFinal;
+                switch (format)
+                {
+                    case "binary":
+                        contentFinal = System.Convert.FromBase64String(payload);
+                        break;
+                    case "text":
+                        contentFinal = System.Text.Encoding.UTF8.GetBytes(payload);
+                        break;
+                    case "text/xml":
+                        contentFinal = System.Text.Encoding.UTF8.GetBytes(payload);
+                        break;
+                    case "xml":
+                        contentFinal = System.Text.Encoding.UTF8.GetBytes(payload);
+                        break;
+
+
+                    default:
+                        contentFinal = System.Convert.FromBase64String(payload);
+                        break;
+                }
+
+                rst.CONTENT = contentFinal;
+            }
+            catch (Exception ex)
+            {
+                rst.IS_CORRUPTED = true;
+                rst.REMARK = ex.Message;
+                rst.INNER_EXCEPTION = ex;
+            }
+
+            return rst;
+        }
+
+        public enum FileFormat
+        {
+            UNDEFINED = 0, XML = 1, TEXT = 2, BINARY = 4
+        }
+
+        protected string fnGetPayload(XmlDocument xd)
+        {
+            try
+            {
+                return (xd.SelectSingleNode("//payload") as XmlElement).InnerXml;
+            }
+            catch
+            {
+                return string.Empty;
+            }
+        }
+
+
+        #endregion
+
+
+
+
+
+
+
+
+    }
+
+    public class ProcessingMetadata
+    {
+        public string SIGNER_CERTIFICATE;
+        public string RECIPIENT_CERTIFICATE;
+        public bool IS_ENVELOPED;
+        public bool IS_COMPRESSED;
+        public bool IS_SIGNED;
+
+        public string FILE_FORMAT;
+
+        public ProcessingMetadata()
+        {
+
+        }
+
+        public ProcessingMetadata(ProcessingMetadata source)
+        {
+            this.SIGNER_CERTIFICATE = source.SIGNER_CERTIFICATE;
+            this.RECIPIENT_CERTIFICATE = source.RECIPIENT_CERTIFICATE;
+            this.IS_ENVELOPED = source.IS_ENVELOPED;
+            this.IS_COMPRESSED = source.IS_COMPRESSED;
+            this.IS_SIGNED = source.IS_SIGNED;
+            this.FILE_FORMAT = source.FILE_FORMAT;
+        }
+
+    }
+
+    public class ProcessingResult
+    {
+        public ProcessingMetadata METADATA;
+        public byte[] CONTENT;
+        public bool IS_CORRUPTED;
+        public string REMARK;
+        public Exception INNER_EXCEPTION;
+
+        public ProcessingResult()
+        {
+
+        }
+
+        public ProcessingResult(ProcessingResult source)
+        {
+            this.METADATA = source.METADATA;
+            this.CONTENT = source.CONTENT;
+            this.IS_CORRUPTED = source.IS_CORRUPTED;
+            this.REMARK = source.REMARK;
+            this.INNER_EXCEPTION = source.INNER_EXCEPTION;
+        }
+    }
+}
