@@ -28,10 +28,11 @@ Public Class LORRANIAMainForm
 
         Next
 
-        ' CurrentDeployment throws when the app is not running as a ClickOnce deployment. The
-        ' title then keeps its designer text.
+        ' CurrentDeployment throws when the app is not running as a ClickOnce deployment, and a
+        ' runtime without ApplicationDeployment (Mono) fails on the type itself. It is read in a
+        ' lambda, so both failures come inside this Try. The title then keeps its designer text.
         Try
-            Me.Text = Text & " Version " & System.Deployment.Application.ApplicationDeployment.CurrentDeployment.CurrentVersion.Major & "." & System.Deployment.Application.ApplicationDeployment.CurrentDeployment.CurrentVersion.Minor & "." & System.Deployment.Application.ApplicationDeployment.CurrentDeployment.CurrentVersion.Build & "." & System.Deployment.Application.ApplicationDeployment.CurrentDeployment.CurrentVersion.Revision
+            Me.Text = Text & " Version " & DirectCast(Function() System.Deployment.Application.ApplicationDeployment.CurrentDeployment.CurrentVersion.Major & "." & System.Deployment.Application.ApplicationDeployment.CurrentDeployment.CurrentVersion.Minor & "." & System.Deployment.Application.ApplicationDeployment.CurrentDeployment.CurrentVersion.Build & "." & System.Deployment.Application.ApplicationDeployment.CurrentDeployment.CurrentVersion.Revision, Func(Of String))()
         Catch ex As Exception
 
         End Try

@@ -1,4 +1,4 @@
-Imports SelviLin.Utilities.CryptographicV8
+Imports SelviLin.Utilities.Cryptographic
 Imports SelviLin.Cryptography
 Imports System.Security.Cryptography.X509Certificates
 Public Class SelectSignerCertControl
@@ -27,7 +27,7 @@ Public Class SelectSignerCertControl
 
         ' The result is a semicolon-separated list of Base64 certificates; null or empty leaves
         ' the list empty.
-        Dim sCertResult As String = CertUtility.ListMyCertificates(True, chkTokenOnly.Checked)
+        Dim sCertResult As String = New CryptographicEngine().ListMyCertificates(True, chkTokenOnly.Checked)
 
 
         If Not String.IsNullOrEmpty(sCertResult) Then
