@@ -48,11 +48,12 @@ namespace SelviLin.Cryptography
 
                 _Store.Open(OpenFlags.ReadOnly);
                 _Repository = _Store.Certificates;
-                // The collection is a snapshot, so the store can be closed before searching it.
-                _Store.Close();
 
                 // With validOnly false, expired or untrusted certificates still match.
                 _FindedCertificates = _Repository.Find(X509FindType.FindByThumbprint,_Certificate2.Thumbprint, false);
+                // Closing the store empties the collection under Mono, so it is closed only after
+                // the search.
+                _Store.Close();
 
                 if (_FindedCertificates.Count == 0)
                 {
