@@ -45,7 +45,7 @@ namespace SelviLin.Utilities.Cryptographic
                 bool mustHavePrivateKey = requirePrivateKey;
                 bool mustBeHardwareBased = requireHardwareBased;
 
-                X509Store store = new X509Store(StoreLocation.CurrentUser);
+                X509Store store = new X509Store(StoreName.My, StoreLocation.CurrentUser);
                 store.Open(OpenFlags.ReadOnly);
                 foreach (X509Certificate2 cert in store.Certificates)
                 {
@@ -641,6 +641,14 @@ namespace SelviLin.Utilities.Cryptographic
                 xmlDoc.LoadXml(content_);
 
                 EncryptedXml encXml = new EncryptedXml(xmlDoc);
+                // Under Mono, EncryptedXml's own search of the "My" store reads the certificates
+                // after closing the store and finds none. The recipient's key is taken from the
+                // store here instead, under a key name put ahead of the package's certificate.
+                X509Certificate2 recipient = SelectFromStoreByBase64(fnGetRecipientCertificateAsBase64(content_));
+                xmlDoc.GetElementsByTagName("X509Data")[0].ParentNode.PrependChild(xmlDoc.CreateElement("KeyName", SignedXml.XmlDsigNamespaceUrl)).InnerText = "recipient";
+                if (recipient != null && recipient.HasPrivateKey) encXml.AddKeyNameMapping("recipient", recipient.PrivateKey);
+                // Mono's CryptoConfig does not know the XML-Enc name of AES-256-CBC.
+                CryptoConfig.AddAlgorithm(typeof(RijndaelManaged), "http://www.w3.org/2001/04/xmlenc#aes256-cbc");
                 encXml.DecryptDocument();
 
                 return xmlDoc;
@@ -860,7 +868,7 @@ namespace SelviLin.Utilities.Cryptographic
             if (string.IsNullOrEmpty(thumbprint_)) return certificate;
             try
             {
-                X509Store store = new X509Store(StoreLocation.CurrentUser);
+                X509Store store = new X509Store(StoreName.My, StoreLocation.CurrentUser);
                 store.Open(OpenFlags.ReadOnly);
                 foreach (X509Certificate2 i in store.Certificates)
                 {
