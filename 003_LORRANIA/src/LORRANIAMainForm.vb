@@ -111,6 +111,7 @@ Public Class LORRANIAMainForm
                 ' enums share the values Yes=6, No=7 and Cancel=2.
                 Dim dialogResult As System.Windows.Forms.DialogResult = MsgBox("File " & outFilePath & " already exists, do you want to override", MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel)
                 If dialogResult = Windows.Forms.DialogResult.No Then
+                    index += 1
                     Continue For
                 End If
                 If dialogResult = Windows.Forms.DialogResult.Yes Then
