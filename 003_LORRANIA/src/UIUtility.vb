@@ -9,8 +9,8 @@ Public Class UIUtility
         If value = 0 Then
             Return "0.0 bytes"
         End If
-        ' CInt rounds to the nearest whole number, so 1000 gives mag 1 and shows "1.0 KB".
-        Dim mag As Integer = CInt(Math.Log(value, 1024))
+        ' The unit is the largest power of 1024 not above the value, so 1000 shows "1,000.0 bytes".
+        Dim mag As Integer = CInt(Math.Floor(Math.Log(value, 1024)))
         Dim adjustedSize As Decimal = (CDec(value) / CDec(1L << (mag * 10)))
         Return String.Format("{0:n1} {1}", adjustedSize, SizeSuffixes(mag))
     End Function

@@ -216,6 +216,9 @@ Public Class LORRANIAMainFormTests
 
         Assert.Equal("0.0 bytes", UIUtility.SizeSuffix(0))
         Assert.Equal("11.0 bytes", UIUtility.SizeSuffix(11))
+        Assert.Equal("45.0 bytes", UIUtility.SizeSuffix(45))
+        Assert.Equal("1,000.0 bytes", UIUtility.SizeSuffix(1000))
+        Assert.Equal("53.6 KB", UIUtility.SizeSuffix(54889))
         Assert.Equal("1.5 KB", UIUtility.SizeSuffix(1536))
         Assert.Equal("3.0 MB", UIUtility.SizeSuffix(3L * 1024 * 1024))
         Assert.Equal("-2.0 KB", UIUtility.SizeSuffix(-2048))
