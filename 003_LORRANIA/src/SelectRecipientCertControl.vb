@@ -52,6 +52,12 @@ Public Class SelectRecipientCertControl
         RaiseEvent NextButtonStateChange(sender, btnStatusArg)
     End Sub
 
+    Private Sub mnuViewCert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuViewCert.Click
+        If lvwCertList.SelectedItems.Count > 0 Then
+            MsgBox(New X509Certificate2(Convert.FromBase64String(SelectedCertificate)).ToString(), MsgBoxStyle.Information)
+        End If
+    End Sub
+
     Private Sub lvwCertList_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lvwCertList.SelectedIndexChanged
 
     End Sub

@@ -102,6 +102,11 @@ Public Class SelectSignerCertControl
     Private Sub chkTokenOnly_CheckedChanged(sender As Object, e As EventArgs) Handles chkTokenOnly.CheckedChanged
         Call LoadCertificate()
     End Sub
+    Private Sub mnuViewCert_Click(sender As Object, e As EventArgs) Handles mnuViewCert.Click
+        If lvwCertList.SelectedItems.Count > 0 Then
+            MsgBox(New X509Certificate2(Convert.FromBase64String(SelectedCertificate)).ToString(), MsgBoxStyle.Information)
+        End If
+    End Sub
 #Region "Property"
     Public ReadOnly Property SelectedCertificate As String
         Get

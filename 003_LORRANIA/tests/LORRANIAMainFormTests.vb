@@ -104,6 +104,27 @@ Public Class LORRANIAMainFormTests
     End Sub
 
     <Fact>
+    Public Sub ViewCertificateInformationShowsTheSelectedCertificateOnly()
+        Dim form As LORRANIAMainForm = StartWithFiles(NewFile(NewFolder(), "a.txt", "a"))
+        Try
+            ChooseSigner(form)
+            Dim viewCertificate As ToolStripItem = Find(Of ListView)(form, "ucSelectCert", "lvwCertList").ContextMenuStrip.Items("mnuViewCert")
+            Dim signer As New Security.Cryptography.X509Certificates.X509Certificate2(Convert.FromBase64String(TestCertificates.Signer))
+
+            Answer(Press("OK"))
+            viewCertificate.PerformClick()
+            Assert.Contains(signer.Subject, Messages.Single())
+            Assert.Contains(signer.Thumbprint, Messages.Single())
+
+            Find(Of ListView)(form, "ucSelectCert", "lvwCertList").SelectedItems.Clear()
+            viewCertificate.PerformClick()
+            Assert.Single(Messages)
+        Finally
+            form.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RecipientPageShowsTheConfiguredCertificateSelected()
         Dim form As LORRANIAMainForm = StartWithFiles(NewFile(NewFolder(), "a.txt", "a"))
         Try

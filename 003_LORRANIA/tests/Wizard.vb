@@ -5,11 +5,14 @@
 Public Module Wizard
     ''' <summary>The text of each message box answered, in order.</summary>
     Public ReadOnly Messages As New List(Of String)
+    ''' <summary>Answers that a failed test left waiting, dropped when the next test starts.</summary>
+    Private pendingTimer As Timer
 
     Public Function Start() As LORRANIAMainForm
         ' The test store must be in place before the program first reads a store.
         If TestCertificates.Signer Is Nothing Then Throw New InvalidOperationException("No test store")
         Messages.Clear()
+        pendingTimer?.Dispose()
         Dim form As New LORRANIAMainForm
         form.Show()
         Application.DoEvents()
@@ -38,6 +41,7 @@ Public Module Wizard
         Dim pending As New Queue(Of Action(Of Form))(answers)
         Dim answered As Form = Nothing
         Dim timer As New Timer With {.Interval = 50}
+        pendingTimer = timer
         AddHandler timer.Tick,
             Sub()
                 Dim dialog As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
