@@ -108,7 +108,8 @@ Public Class LORRANIAMainFormTests
         Dim form As LORRANIAMainForm = StartWithFiles(NewFile(NewFolder(), "a.txt", "a"))
         Try
             ChooseSigner(form)
-            Dim viewCertificate As ToolStripItem = Find(Of ListView)(form, "ucSelectCert", "lvwCertList").ContextMenuStrip.Items("mnuViewCert")
+            Dim certificates As ListView = Find(Of ListView)(form, "ucSelectCert", "lvwCertList")
+            Dim viewCertificate As ToolStripItem = certificates.ContextMenuStrip.Items("mnuViewCert")
             Dim signer As New Security.Cryptography.X509Certificates.X509Certificate2(Convert.FromBase64String(TestCertificates.Signer))
 
             Answer(Press("OK"))
@@ -116,7 +117,7 @@ Public Class LORRANIAMainFormTests
             Assert.Contains(signer.Subject, Messages.Single())
             Assert.Contains(signer.Thumbprint, Messages.Single())
 
-            Find(Of ListView)(form, "ucSelectCert", "lvwCertList").SelectedItems.Clear()
+            certificates.SelectedItems.Clear()
             viewCertificate.PerformClick()
             Assert.Single(Messages)
         Finally
