@@ -55,7 +55,7 @@ namespace SelviLin.Utilities.Cryptographic
                         bool hasPrivateKey = cert.HasPrivateKey;
                         if (mustHavePrivateKey && !hasPrivateKey) continue;
 
-                        bool hardwareBased = hasPrivateKey && ((cert.PrivateKey as ICspAsymmetricAlgorithm).CspKeyContainerInfo.HardwareDevice);
+                        bool hardwareBased = mustBeHardwareBased && hasPrivateKey && ((cert.PrivateKey as ICspAsymmetricAlgorithm)?.CspKeyContainerInfo.HardwareDevice ?? false);
                         if (mustBeHardwareBased && !hardwareBased) continue;
 
                         string base64 = Convert.ToBase64String(cert.GetRawCertData());
@@ -345,7 +345,7 @@ namespace SelviLin.Utilities.Cryptographic
 
                 byte[] content = pr.CONTENT;
 
-                f = File.OpenWrite(filenameOutput);
+                f = File.Create(filenameOutput);
                 f.Write(content, 0, content.Length);
                 f.Close();
 
@@ -398,7 +398,10 @@ namespace SelviLin.Utilities.Cryptographic
             {
                 r = fnExtractContent(xdInput.DocumentElement.OuterXml);
             }
-            catch { }
+            catch
+            {
+                throw;
+            }
 
             return r;
         }
@@ -926,6 +929,20 @@ namespace SelviLin.Utilities.Cryptographic
 
             try
             {
+                // Unsigned content that is not XML-friendly goes in as UTF-8 Base64, as SignAsXML does.
+                bool isXML = sign_;
+                try
+                {
+                    if (!isXML) new XmlDocument().LoadXml(string.Format("<c>{0}</c>", content_));
+                    isXML = true;
+                }
+                catch { }
+                if (!isXML)
+                {
+                    content_ = Convert.ToBase64String(Encoding.UTF8.GetBytes(content_));
+                    format_ = "text/utf8";
+                }
+
                 byte[] uncompressedContent = System.Text.Encoding.UTF8.GetBytes((!sign_)
                                                         ? string.Format(@"<container sign='false' format='{1}'><payload>{0}</payload></container>", content_, format_)
                                                         : SignAsXML(content_, signerCertificate_, format_).OuterXml);

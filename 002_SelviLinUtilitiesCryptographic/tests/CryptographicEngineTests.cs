@@ -66,6 +66,7 @@ namespace SelviLin.Utilities.Cryptographic.Tests
             string folder = NewFolder();
             byte[] original = new byte[] { 0, 1, 2, 255, 254, 10, 13 };
             File.WriteAllBytes(Path.Combine(folder, "in.bin"), original);
+            File.WriteAllText(Path.Combine(folder, "out.bin"), "an earlier, longer output");
 
             Assert.Equal("success", engine.PrepareBinaryFileAsXMLFile(Path.Combine(folder, "in.bin"), Path.Combine(folder, "in.xml"), true, true, true, TestCertificates.Signer, TestCertificates.Recipient));
             Assert.Equal(0, engine.ReversePreparation(Path.Combine(folder, "in.xml"), Path.Combine(folder, "out.bin")));
@@ -112,9 +113,11 @@ namespace SelviLin.Utilities.Cryptographic.Tests
             string package = engine.PrepareTextAsXMLString("plain text", false, false, false, TestCertificates.Signer, TestCertificates.Recipient);
 
             ProcessingResult result = Reverse(package);
+            ProcessingResult markup = Reverse(engine.PrepareTextAsXMLString("Tom & Jerry < 3", false, false, false, TestCertificates.Signer, TestCertificates.Recipient));
 
             Assert.DoesNotContain("EncryptedData", package);
             Assert.Equal("plain text", Encoding.UTF8.GetString(result.CONTENT));
+            Assert.Equal("Tom & Jerry < 3", Encoding.UTF8.GetString(markup.CONTENT));
             Assert.False(result.METADATA.IS_SIGNED || result.METADATA.IS_COMPRESSED || result.METADATA.IS_ENVELOPED);
             Assert.Null(result.METADATA.SIGNER_CERTIFICATE);
             Assert.Equal("text", result.METADATA.FILE_FORMAT);
@@ -147,7 +150,7 @@ namespace SelviLin.Utilities.Cryptographic.Tests
         [Fact]
         public void InputThatIsNotAPackageIsRefused()
         {
-            Assert.Null(Reverse("<container><payload>x</payload></container>"));
+            Assert.Throws<ArgumentException>(() => Reverse("<container><payload>x</payload></container>"));
             Assert.Throws<XmlException>(() => Reverse("not xml"));
         }
     }
