@@ -123,12 +123,21 @@ Public Class LORRANIAMainForm
                     Exit Sub
                 End If
             End If
-            If ucProcessFile.rdbV2.Checked Then
-                SelviLin.Cryptography.Pkcs7.PrepareData(filePath, outFilePath, certPath, recipientCertPath)
-            Else
-                Dim cryptographicEngine As New SelviLin.Utilities.Cryptographic.CryptographicEngine
-                cryptographicEngine.PrepareBinaryFileAsXMLFile(filePath, outFilePath, True, True, True, certPath, recipientCertPath)
-            End If
+            Try
+                If ucProcessFile.rdbV2.Checked Then
+                    SelviLin.Cryptography.Pkcs7.PrepareData(filePath, outFilePath, certPath, recipientCertPath)
+                Else
+                    Dim cryptographicEngine As New SelviLin.Utilities.Cryptographic.CryptographicEngine
+                    cryptographicEngine.PrepareBinaryFileAsXMLFile(filePath, outFilePath, True, True, True, certPath, recipientCertPath)
+                End If
+            Catch ex As Exception
+                ' A file that cannot be prepared stops the run as Cancel does, and says why.
+                MsgBox(ex.Message, MsgBoxStyle.Critical)
+                btnNext.Enabled = True
+                btnBack.Enabled = True
+                Me.Cursor = Cursors.Default
+                Exit Sub
+            End Try
 
             ucProcessFile.UpdateFileInfo(index, outFilePath)
             index += 1

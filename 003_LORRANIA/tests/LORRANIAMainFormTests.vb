@@ -208,6 +208,24 @@ Public Class LORRANIAMainFormTests
     End Sub
 
     <Fact>
+    Public Sub FinishThatCannotPrepareAFileSaysWhyAndGivesTheButtonsBack()
+        Dim input As String = NewFile(NewFolder(), "a.txt", "a")
+        Dim form As LORRANIAMainForm = StartWithFiles(input)
+        Try
+            GoToProcessPage(form, NewFolder())
+            File.Delete(input)
+            Answer(Press("OK"))
+            Click(form, "btnNext")
+
+            Assert.Contains(input, Messages.Single())
+            Assert.True(Find(Of Button)(form, "btnNext").Enabled AndAlso Find(Of Button)(form, "btnBack").Enabled)
+            Assert.Equal(Cursors.Default, form.Cursor)
+        Finally
+            form.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub BackAndNextMoveThroughThePagesWithTheStateEachPageReports()
         Dim form As LORRANIAMainForm = StartWithFiles(NewFile(NewFolder(), "a.txt", "a"))
         Try
