@@ -930,17 +930,17 @@ namespace SelviLin.Utilities.Cryptographic
             try
             {
                 // Unsigned content that is not XML-friendly goes in as UTF-8 Base64, as SignAsXML does.
-                bool isXML = sign_;
-                try
+                if (!sign_)
                 {
-                    if (!isXML) new XmlDocument().LoadXml(string.Format("<c>{0}</c>", content_));
-                    isXML = true;
-                }
-                catch { }
-                if (!isXML)
-                {
-                    content_ = Convert.ToBase64String(Encoding.UTF8.GetBytes(content_));
-                    format_ = "text/utf8";
+                    try
+                    {
+                        new XmlDocument().LoadXml(string.Format("<c>{0}</c>", content_));
+                    }
+                    catch
+                    {
+                        content_ = Convert.ToBase64String(Encoding.UTF8.GetBytes(content_));
+                        format_ = "text/utf8";
+                    }
                 }
 
                 byte[] uncompressedContent = System.Text.Encoding.UTF8.GetBytes((!sign_)
