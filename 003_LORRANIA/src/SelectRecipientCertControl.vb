@@ -7,7 +7,7 @@ Public Class SelectRecipientCertControl
     Public Event BackButtonStateChange(ByVal sender As Object, ByVal e As ButtonStatusArg)
     Public Event NextButtonStateChange(ByVal sender As Object, ByVal e As ButtonStatusArg)
 
-    Private Sub SelectSignerCertControl_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub SelectRecipientCertControl_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         ' Skipped in the designer so it does not read app settings or parse a certificate.
         If Not Me.DesignMode = True Then
             Call LoadCertificate()
