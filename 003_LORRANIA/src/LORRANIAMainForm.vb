@@ -96,8 +96,8 @@ Public Class LORRANIAMainForm
         btnBack.Enabled = False
 
         Dim filePathList() As String = ucSelectFile.SelectedFileList
-        Dim certPath As String = ucSelectCert.SelectedCertificate
-        Dim recipientCertPath As String = ucSelectRecipientCert.SelectedCertificate
+        Dim signerCertificate As String = ucSelectCert.SelectedCertificate
+        Dim recipientCertificate As String = ucSelectRecipientCert.SelectedCertificate
         Dim outputPath As String = ucProcessFile.OutputPath
         Dim index As Integer = 0
 
@@ -125,10 +125,10 @@ Public Class LORRANIAMainForm
             End If
             Try
                 If ucProcessFile.rdbV2.Checked Then
-                    SelviLin.Cryptography.Pkcs7.PrepareData(filePath, outFilePath, certPath, recipientCertPath)
+                    SelviLin.Cryptography.Pkcs7.PrepareData(filePath, outFilePath, signerCertificate, recipientCertificate)
                 Else
                     Dim cryptographicEngine As New SelviLin.Utilities.Cryptographic.CryptographicEngine
-                    cryptographicEngine.PrepareBinaryFileAsXMLFile(filePath, outFilePath, True, True, True, certPath, recipientCertPath)
+                    cryptographicEngine.PrepareBinaryFileAsXMLFile(filePath, outFilePath, True, True, True, signerCertificate, recipientCertificate)
                 End If
             Catch ex As Exception
                 ' A file that cannot be prepared stops the run as Cancel does, and says why.
