@@ -34,22 +34,21 @@ Public Class SelectSignerCertControl
             Dim rgslCertInfos As String()
             rgslCertInfos = sCertResult.Split(";"c)
 
-            Dim dvResult As New DataView
             For Each sCertInfo As String In rgslCertInfos
                 ' An entry that does not decode to a certificate throws here and stops the
                 ' listing.
                 Dim pubCert As New X509Certificate2(Convert.FromBase64String(sCertInfo))
 
                 Dim sCertBase64 As String = Convert.ToBase64String(pubCert.GetRawCertData())
-                Dim lisViewItem As ListViewItem
-                lisViewItem = lvwCertList.Items.Add(pubCert.SubjectName.Name)
-                lisViewItem.SubItems.Add(pubCert.IssuerName.Name)
-                lisViewItem.SubItems.Add(CStr(pubCert.Version))
-                lisViewItem.SubItems.Add(CStr(pubCert.NotBefore))
-                lisViewItem.SubItems.Add(CStr(pubCert.NotAfter))
+                Dim item As ListViewItem
+                item = lvwCertList.Items.Add(pubCert.SubjectName.Name)
+                item.SubItems.Add(pubCert.IssuerName.Name)
+                item.SubItems.Add(CStr(pubCert.Version))
+                item.SubItems.Add(CStr(pubCert.NotBefore))
+                item.SubItems.Add(CStr(pubCert.NotAfter))
 
                 ' The Tag holds the raw certificate as Base64, which SelectedCertificate returns.
-                lisViewItem.Tag = sCertBase64
+                item.Tag = sCertBase64
             Next
         End If
 
