@@ -4,7 +4,7 @@ Public Class UIUtility
 
     Public Shared Function SizeSuffix(value As Long) As String
         If value < 0 Then
-            Return System.Convert.ToString("-") + SizeSuffix(-value)
+            Return "-" + SizeSuffix(-value)
         End If
         If value = 0 Then
             Return "0.0 bytes"
