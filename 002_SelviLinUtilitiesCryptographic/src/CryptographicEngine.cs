@@ -42,9 +42,6 @@ namespace SelviLin.Utilities.Cryptographic
             {
                 string r = string.Empty;
 
-                bool mustHavePrivateKey = requirePrivateKey;
-                bool mustBeHardwareBased = requireHardwareBased;
-
                 X509Store store = new X509Store(StoreName.My, StoreLocation.CurrentUser);
                 store.Open(OpenFlags.ReadOnly);
                 foreach (X509Certificate2 cert in store.Certificates)
@@ -53,10 +50,10 @@ namespace SelviLin.Utilities.Cryptographic
                     try
                     {
                         bool hasPrivateKey = cert.HasPrivateKey;
-                        if (mustHavePrivateKey && !hasPrivateKey) continue;
+                        if (requirePrivateKey && !hasPrivateKey) continue;
 
-                        bool hardwareBased = mustBeHardwareBased && hasPrivateKey && ((cert.PrivateKey as ICspAsymmetricAlgorithm)?.CspKeyContainerInfo.HardwareDevice ?? false);
-                        if (mustBeHardwareBased && !hardwareBased) continue;
+                        bool hardwareBased = requireHardwareBased && hasPrivateKey && ((cert.PrivateKey as ICspAsymmetricAlgorithm)?.CspKeyContainerInfo.HardwareDevice ?? false);
+                        if (requireHardwareBased && !hardwareBased) continue;
 
                         string base64 = Convert.ToBase64String(cert.GetRawCertData());
 
@@ -78,18 +75,11 @@ namespace SelviLin.Utilities.Cryptographic
         }
         public string SignContentAsXML(string content, string certificateBase64)
         {
-            string content_ = string.Empty;
-
-            string maskedCertificateBase64 = string.Empty;
-
-            content_ = content;
-            maskedCertificateBase64 = certificateBase64;
-
             string format = "n/a";
 
             try
             {
-                XmlDocument xdr = SignAsXML(content_, maskedCertificateBase64, format);
+                XmlDocument xdr = SignAsXML(content, certificateBase64, format);
                 return (xdr != null) ? xdr.DocumentElement.OuterXml : string.Empty;
             }
             catch (Exception ex)
@@ -100,16 +90,9 @@ namespace SelviLin.Utilities.Cryptographic
         }
         public string EnvelopeContentAsXML(string content, string certificateBase64) 
         {
-            string content_ = string.Empty;
-
-            string maskedCertificateBase64 = string.Empty;
-
-            content_ = content;
-            maskedCertificateBase64 = certificateBase64;
-            
             try
             {
-                XmlDocument xdr = EnvelopeAsXML(content_, maskedCertificateBase64);
+                XmlDocument xdr = EnvelopeAsXML(content, certificateBase64);
                 return (xdr != null) ? xdr.DocumentElement.OuterXml : string.Empty;
             }
             catch (Exception ex)
@@ -126,22 +109,11 @@ namespace SelviLin.Utilities.Cryptographic
         {
             string r = string.Empty;
 
-            string content_ = string.Empty;
-            string signerCertificate_ = string.Empty;
-            string recipientCertificate_ = string.Empty;
-
-
-            content_ = content;
-            bool sign_ = sign;
-            bool compress_ = compress;
-            bool encrypt_ = encrypt;
-            signerCertificate_ = signerCertificate;
-            recipientCertificate_ = recipientCertificate;
             string format_ = "text";
 
             try
             {
-                XmlDocument xdr = PrepareAsXML(content_, sign_, signerCertificate_, compress_, encrypt_, recipientCertificate_, format_);
+                XmlDocument xdr = PrepareAsXML(content, sign, signerCertificate, compress, encrypt, recipientCertificate, format_);
                 if (xdr != null) r = xdr.OuterXml;
             }
             catch (Exception ex)
@@ -158,26 +130,15 @@ namespace SelviLin.Utilities.Cryptographic
         {
             string r = string.Empty;
 
-            string filenameInput_ = string.Empty;
-            string signerCertificate_ = string.Empty;
-            string recipientCertificate_ = string.Empty;
-
-
-            filenameInput_ = filenameInput;
-            bool sign_ = sign;
-            bool compress_ = compress;
-            bool encrypt_ = encrypt;
-            signerCertificate_ = signerCertificate;
-            recipientCertificate_ = recipientCertificate;
             string format_ = "xml";
 
             try
             {
-                StreamReader sr = new StreamReader(filenameInput_);
+                StreamReader sr = new StreamReader(filenameInput);
                 string r1 = sr.ReadToEnd();
                 sr.Close();
 
-                XmlDocument xdr = PrepareAsXML(r1, sign_, signerCertificate_, compress_, encrypt_, recipientCertificate_, format_);
+                XmlDocument xdr = PrepareAsXML(r1, sign, signerCertificate, compress, encrypt, recipientCertificate, format_);
                 if (xdr != null) r = xdr.OuterXml;
             }
             catch (Exception ex)
@@ -194,29 +155,18 @@ namespace SelviLin.Utilities.Cryptographic
         {
             string r = string.Empty;
 
-            string filenameInput_ = string.Empty;
-            string signerCertificate_ = string.Empty;
-            string recipientCertificate_ = string.Empty;
-
-
-            filenameInput_ = filenameInput;
-            bool sign_ = sign;
-            bool compress_ = compress;
-            bool encrypt_ = encrypt;
-            signerCertificate_ = signerCertificate;
-            recipientCertificate_ = recipientCertificate;
             string format_ = "binary";
 
             try
             {
-                Stream s = File.OpenRead(filenameInput_);
+                Stream s = File.OpenRead(filenameInput);
                 byte[] content = new byte[s.Length];
                 s.Read(content, 0, (int)s.Length);
                 s.Close();
 
                 XmlDocument xdr = PrepareAsXML(
                                         Convert.ToBase64String(content),
-                                        sign_, signerCertificate_, compress_, encrypt_, recipientCertificate_, format_);
+                                        sign, signerCertificate, compress, encrypt, recipientCertificate, format_);
                 if (xdr != null) r = xdr.OuterXml;
             }
             catch (Exception ex)
@@ -233,33 +183,20 @@ namespace SelviLin.Utilities.Cryptographic
         {
             string r = string.Empty;
 
-            string filenameInput_ = string.Empty;
-            string filenameOutput_ = string.Empty;
-            string signerCertificate_ = string.Empty;
-            string recipientCertificate_ = string.Empty;
-
-
-            filenameInput_ = filenameInput;
-            filenameOutput_ = filenameOutput;
-            bool sign_ = sign;
-            bool compress_ = compress;
-            bool encrypt_ = encrypt;
-            signerCertificate_ = signerCertificate;
-            recipientCertificate_ = recipientCertificate;
             string format_ = "binary";
 
             try
             {
-                Stream s = File.OpenRead(filenameInput_);
+                Stream s = File.OpenRead(filenameInput);
                 byte[] content = new byte[s.Length];
                 s.Read(content, 0, (int)s.Length);
                 s.Close();
 
                 XmlDocument xdr = PrepareAsXML(
                                         Convert.ToBase64String(content),
-                                        sign_, signerCertificate_, compress_, encrypt_, recipientCertificate_, format_);
+                                        sign, signerCertificate, compress, encrypt, recipientCertificate, format_);
 
-                if (xdr != null) xdr.Save(filenameOutput_);
+                if (xdr != null) xdr.Save(filenameOutput);
                 if (xdr != null) r = "success";
             }
             catch (Exception ex)
@@ -277,30 +214,16 @@ namespace SelviLin.Utilities.Cryptographic
         {
             string r = string.Empty;
 
-            string filenameInput_ = string.Empty;
-            string filenameOutput_ = string.Empty;
-            string signerCertificate_ = string.Empty;
-            string recipientCertificate_ = string.Empty;
-
-            filenameInput_ = filenameInput;
-            filenameOutput_ = filenameOutput;
-            bool sign_ = sign;
-            bool compress_ = compress;
-            bool encrypt_ = encrypt;
-            signerCertificate_ = signerCertificate;
-            recipientCertificate_ = recipientCertificate;
-            FileFormat formatCode_ = format;
-
             try
             {
-                Stream s = File.OpenRead(filenameInput_);
+                Stream s = File.OpenRead(filenameInput);
                 byte[] content = new byte[s.Length];
                 s.Read(content, 0, (int)s.Length);
                 s.Close();
 
                 string payload = string.Empty;
                 string formatLabel = string.Empty;
-                switch (formatCode_)
+                switch (format)
                 {
                     case FileFormat.XML:
                         payload = Encoding.UTF8.GetString(content);
@@ -322,9 +245,9 @@ namespace SelviLin.Utilities.Cryptographic
 
                 XmlDocument xdr = PrepareAsXML(
                                            payload,
-                                           sign_, signerCertificate_, compress_, encrypt_, recipientCertificate_, formatLabel);
+                                           sign, signerCertificate, compress, encrypt, recipientCertificate, formatLabel);
 
-                if (xdr != null) xdr.Save(filenameOutput_);
+                if (xdr != null) xdr.Save(filenameOutput);
                 if (xdr != null) r = "success";
             }
             catch (Exception ex)
@@ -378,13 +301,12 @@ namespace SelviLin.Utilities.Cryptographic
             ProcessingResult r = null;
 
             string xml = string.Empty;
-            byte[] content_ = content;
 
             XmlDocument xdInput;
 
             try
             {
-                xml = Encoding.UTF8.GetString(content_);
+                xml = Encoding.UTF8.GetString(content);
                 xdInput = new XmlDocument();
                 xdInput.XmlResolver = null;
                 xdInput.LoadXml(xml);
@@ -410,12 +332,10 @@ namespace SelviLin.Utilities.Cryptographic
         #region SERVICE
         protected bool VerifySignatureXML(string content)
         {
-            string content_ = content;
-
             try
             {
                 XmlDocument doc = new XmlDocument();
-                doc.LoadXml(content_);
+                doc.LoadXml(content);
 
                 SignedXml signedXml = new SignedXml(doc);
                 XmlElement nodeSignature = (doc.GetElementsByTagName("Signature")[0] as XmlElement);
@@ -433,14 +353,13 @@ namespace SelviLin.Utilities.Cryptographic
         protected string fnGetSignerCertificateAsBase64(string content)
         {
             string r = string.Empty;
-            string content_ = content;
 
             XmlDocument xdc = new XmlDocument();
-            xdc.LoadXml(content_);
+            xdc.LoadXml(content);
 
             try
             {
-                xdc.LoadXml(content_);
+                xdc.LoadXml(content);
 
                 r = xdc.GetElementsByTagName("X509Certificate")[0].InnerXml;
 
@@ -451,20 +370,15 @@ namespace SelviLin.Utilities.Cryptographic
         }
         protected XmlDocument SignXML(string contentXMLFriendly, string signerCertificate, string format)
         {
-            string content_ = string.Empty;
-
-            string signerCertificate_ = string.Empty;
             string format_ = string.Empty;
 
-            content_ = contentXMLFriendly;
-            signerCertificate_ = signerCertificate;
             format_ = (!string.IsNullOrEmpty(format)) ? format : "n/a";
 
             XmlDocument xd = new XmlDocument();
             string content = string.Empty;
             try
             {
-                content = string.Format(@"<container sign='true' format='{1}'><payload>{0}</payload></container>", content_, format_);
+                content = string.Format(@"<container sign='true' format='{1}'><payload>{0}</payload></container>", contentXMLFriendly, format_);
                 xd.LoadXml(content);
             }
             catch (Exception ex)
@@ -483,7 +397,7 @@ namespace SelviLin.Utilities.Cryptographic
                 reference.AddTransform(env);
                 signedXml.AddReference(reference);
 
-                X509Certificate2 certificate = SelectFromStoreByBase64(signerCertificate_);
+                X509Certificate2 certificate = SelectFromStoreByBase64(signerCertificate);
                 AsymmetricAlgorithm key = certificate.PrivateKey;
 
 
@@ -514,17 +428,13 @@ namespace SelviLin.Utilities.Cryptographic
         }
         protected XmlDocument SignAsXML(byte[] content, string signerCertificate, string format)
         {
-            string signerCertificate_ = string.Empty;
             string format_ = string.Empty;
 
-            byte[] content_ = content;
-
-            signerCertificate_ = signerCertificate;
             format_ = (!string.IsNullOrEmpty(format)) ? format : "binary";
 
             try
             {
-                return SignXML(Convert.ToBase64String(content_), signerCertificate_, format_);
+                return SignXML(Convert.ToBase64String(content), signerCertificate, format_);
             }
             catch (Exception ex)
             {
@@ -536,12 +446,8 @@ namespace SelviLin.Utilities.Cryptographic
         {
             bool isXML = false;
 
-            string content_ = string.Empty;
-            string signerCertificate_ = string.Empty;
             string format_ = string.Empty;
 
-            content_ = content;
-            signerCertificate_ = signerCertificate;
             format_ = (!string.IsNullOrEmpty(format)) ? format : "text";
 
             try
@@ -557,14 +463,14 @@ namespace SelviLin.Utilities.Cryptographic
                 XmlDocument r1;
                 if (!isXML)
                 {
-                    byte[] a = Encoding.UTF8.GetBytes(content_);
+                    byte[] a = Encoding.UTF8.GetBytes(content);
                     string fu8 = "text/utf8";
-                    r1 = SignAsXML(a, signerCertificate_, fu8);
+                    r1 = SignAsXML(a, signerCertificate, fu8);
                 }
                 else
                 {
                     if (format_ != "xml" && format_ != "binary") format_ = "text/xml";
-                    r1 = SignXML(content_, signerCertificate_, format_);
+                    r1 = SignXML(content, signerCertificate, format_);
                 }
 
                 return r1;
@@ -577,16 +483,14 @@ namespace SelviLin.Utilities.Cryptographic
         }
         protected XmlDocument SignAsXML(XmlDocument xdContent, string signerCertificate, string format)
         {
-            XmlDocument xdContent_ = xdContent;
-            string signerCertificate_ = signerCertificate;
             string format_ = (!string.IsNullOrEmpty(format)) ? format : "xml";
 
             if (xdContent == null) throw new ApplicationException("Could not sign an empty XML.");
 
             try
             {
-                if (xdContent_.FirstChild is XmlDeclaration) xdContent_.RemoveChild(xdContent.FirstChild);
-                return SignXML(xdContent_.OuterXml, signerCertificate_, format_);
+                if (xdContent.FirstChild is XmlDeclaration) xdContent.RemoveChild(xdContent.FirstChild);
+                return SignXML(xdContent.OuterXml, signerCertificate, format_);
             }
             catch (Exception ex)
             {
@@ -597,10 +501,9 @@ namespace SelviLin.Utilities.Cryptographic
 
         protected byte[] Compress(byte[] content)
         {
-            byte[] content_ = content;
             try
             {
-                Stream s = new MemoryStream(content_);
+                Stream s = new MemoryStream(content);
                 Stream r = new MemoryStream();
 
                 GZipStream gzs = new GZipStream(r, CompressionMode.Compress);
@@ -617,11 +520,9 @@ namespace SelviLin.Utilities.Cryptographic
         }
         protected byte[] DeCompress(byte[] content)
         {
-            byte[] content_ = content;
-
             try
             {
-                Stream s = new MemoryStream(content_);
+                Stream s = new MemoryStream(content);
                 Stream r = new MemoryStream();
                 GZipStream gzs = new GZipStream(s, CompressionMode.Decompress);
                 gzs.CopyTo(r);
@@ -636,18 +537,16 @@ namespace SelviLin.Utilities.Cryptographic
         }
         protected XmlDocument UnEnvelopeXML(string content)
         {
-            string content_ = content;
-
             try
             {
                 XmlDocument xmlDoc = new XmlDocument();
-                xmlDoc.LoadXml(content_);
+                xmlDoc.LoadXml(content);
 
                 EncryptedXml encXml = new EncryptedXml(xmlDoc);
                 // Under Mono, EncryptedXml's own search of the "My" store reads the certificates
                 // after closing the store and finds none. The recipient's key is taken from the
                 // store here instead, under a key name put ahead of the package's certificate.
-                X509Certificate2 recipient = SelectFromStoreByBase64(fnGetRecipientCertificateAsBase64(content_));
+                X509Certificate2 recipient = SelectFromStoreByBase64(fnGetRecipientCertificateAsBase64(content));
                 xmlDoc.GetElementsByTagName("X509Data")[0].ParentNode.PrependChild(xmlDoc.CreateElement("KeyName", SignedXml.XmlDsigNamespaceUrl)).InnerText = "recipient";
                 if (recipient != null && recipient.HasPrivateKey) encXml.AddKeyNameMapping("recipient", recipient.PrivateKey);
                 // Mono's CryptoConfig does not know the XML-Enc name of AES-256-CBC.
@@ -665,13 +564,12 @@ namespace SelviLin.Utilities.Cryptographic
         protected string fnGetRecipientCertificateAsBase64(string content)
         {
             string r = string.Empty;
-            string content_ = content;
 
             XmlDocument xdc = new XmlDocument();
 
             try
             {
-                xdc.LoadXml(content_);
+                xdc.LoadXml(content);
 
                 r = xdc.GetElementsByTagName("X509Certificate")[0].InnerXml;
 
@@ -682,12 +580,6 @@ namespace SelviLin.Utilities.Cryptographic
         }
         protected XmlDocument EnvelopeXML(string contentXMLFriendly, string recipientCertificate)
         {
-            string contentXMLFriendly_ = string.Empty;
-            string recipientCertificate_ = string.Empty;
-
-            contentXMLFriendly_ = contentXMLFriendly;
-            recipientCertificate_ = recipientCertificate;
-
             string EncryptedDataXMLType = "http://www.w3.org/2001/04/xmlenc#Element";
             string EncryptedDataMethod = "http://www.w3.org/2001/04/xmlenc#aes256-cbc"; // AES-256 CBC
             string EncryptedKeyMethod = "http://www.w3.org/2001/04/xmlenc#rsa-1_5"; // RSA Encryption Version 1.5
@@ -698,7 +590,7 @@ namespace SelviLin.Utilities.Cryptographic
 
             try
             {
-                x509CertificateRaw = Convert.FromBase64String(recipientCertificate_);
+                x509CertificateRaw = Convert.FromBase64String(recipientCertificate);
                 x509Certificate = new X509Certificate2(x509CertificateRaw);
             }
             catch (Exception ex)
@@ -712,7 +604,7 @@ namespace SelviLin.Utilities.Cryptographic
                 RSACryptoServiceProvider publicKey = (x509Certificate.PublicKey.Key as RSACryptoServiceProvider);
                 XmlDocument xd = new XmlDocument();
                 //Create the XML File
-                string content = string.Format(@"<container encrypt='true'><payload>{0}</payload></container>", contentXMLFriendly_);
+                string content = string.Format(@"<container encrypt='true'><payload>{0}</payload></container>", contentXMLFriendly);
                 xd.PreserveWhitespace = true;
                 xd.LoadXml(content);
 
@@ -784,12 +676,9 @@ namespace SelviLin.Utilities.Cryptographic
         }
         protected XmlDocument EnvelopeAsXML(byte[] content, string recipientCertificate)
         {
-            byte[] content_ = content;
-            string recipientCertificate_ = recipientCertificate;
-
             try
             {
-                return EnvelopeXML(Convert.ToBase64String(content_), recipientCertificate_);
+                return EnvelopeXML(Convert.ToBase64String(content), recipientCertificate);
             }
             catch (Exception ex)
             {
@@ -801,11 +690,6 @@ namespace SelviLin.Utilities.Cryptographic
         {
             bool isXML = false;
 
-            string content_ = string.Empty;
-            string recipientCertificate_ = string.Empty;
-
-            content_ = content;
-            recipientCertificate_ = recipientCertificate;
             try
             {
                 try
@@ -816,7 +700,7 @@ namespace SelviLin.Utilities.Cryptographic
                 }
                 catch { }
 
-                return (isXML) ? EnvelopeXML(content_, recipientCertificate_) : EnvelopeAsXML(Encoding.UTF8.GetBytes(content_), recipientCertificate_);
+                return (isXML) ? EnvelopeXML(content, recipientCertificate) : EnvelopeAsXML(Encoding.UTF8.GetBytes(content), recipientCertificate);
             }
             catch (Exception ex)
             {
@@ -826,15 +710,12 @@ namespace SelviLin.Utilities.Cryptographic
         }
         protected XmlDocument EnvelopeAsXML(XmlDocument xdContent, string recipientCertificate)
         {
-            XmlDocument xdContent_ = xdContent;
-            string recipientCertificate_ = recipientCertificate;
-
             if (xdContent == null) throw new ApplicationException("Could not envelope an empty XML.");
 
             try
             {
-                if (xdContent_.FirstChild is XmlDeclaration) xdContent_.RemoveChild(xdContent.FirstChild);
-                return EnvelopeXML(xdContent_.OuterXml, recipientCertificate_);
+                if (xdContent.FirstChild is XmlDeclaration) xdContent.RemoveChild(xdContent.FirstChild);
+                return EnvelopeXML(xdContent.OuterXml, recipientCertificate);
             }
             catch (Exception ex)
             {
@@ -846,13 +727,11 @@ namespace SelviLin.Utilities.Cryptographic
         {
             X509Certificate2 certificate = null;
 
-            string certificateBase64_ = certificateBase64;
-
-            if (string.IsNullOrEmpty(certificateBase64_)) return certificate;
+            if (string.IsNullOrEmpty(certificateBase64)) return certificate;
 
             try
             {
-                X509Certificate2 c = new X509Certificate2(Convert.FromBase64String(certificateBase64_));
+                X509Certificate2 c = new X509Certificate2(Convert.FromBase64String(certificateBase64));
 
                 return SelectFromStoreByThumbprint(c.Thumbprint);
             }
@@ -866,16 +745,15 @@ namespace SelviLin.Utilities.Cryptographic
         {
             X509Certificate2 certificate = null;
             X509Certificate2 r = null;
-            string thumbprint_ = thumbprint;
 
-            if (string.IsNullOrEmpty(thumbprint_)) return certificate;
+            if (string.IsNullOrEmpty(thumbprint)) return certificate;
             try
             {
                 X509Store store = new X509Store(StoreName.My, StoreLocation.CurrentUser);
                 store.Open(OpenFlags.ReadOnly);
                 foreach (X509Certificate2 i in store.Certificates)
                 {
-                    if (i.Thumbprint == thumbprint_)
+                    if (i.Thumbprint == thumbprint)
                     {
                         r = i;
                         break;
@@ -915,22 +793,15 @@ namespace SelviLin.Utilities.Cryptographic
                                    string format)
         {
             string content_ = string.Empty;
-            string signerCertificate_ = string.Empty;
-            string recipientCertificate_ = string.Empty;
             string format_ = string.Empty;
 
             content_ = content;
-            bool sign_ = sign;
-            bool compress_ = compress;
-            bool encrypt_ = encrypt;
-            signerCertificate_ = signerCertificate;
-            recipientCertificate_ = recipientCertificate;
             format_ = (!string.IsNullOrEmpty(format)) ? format : "n/a";
 
             try
             {
                 // Unsigned content that is not XML-friendly goes in as UTF-8 Base64, as SignAsXML does.
-                if (!sign_)
+                if (!sign)
                 {
                     try
                     {
@@ -943,15 +814,15 @@ namespace SelviLin.Utilities.Cryptographic
                     }
                 }
 
-                byte[] uncompressedContent = System.Text.Encoding.UTF8.GetBytes((!sign_)
+                byte[] uncompressedContent = System.Text.Encoding.UTF8.GetBytes((!sign)
                                                         ? string.Format(@"<container sign='false' format='{1}'><payload>{0}</payload></container>", content_, format_)
-                                                        : SignAsXML(content_, signerCertificate_, format_).OuterXml);
+                                                        : SignAsXML(content_, signerCertificate, format_).OuterXml);
 
-                byte[] finalBinaryContent = (!compress_) ? uncompressedContent : Compress(uncompressedContent);
+                byte[] finalBinaryContent = (!compress) ? uncompressedContent : Compress(uncompressedContent);
                 XmlDocument xd = null;
-                if (encrypt_)
+                if (encrypt)
                 {
-                    xd = EnvelopeAsXML(finalBinaryContent, recipientCertificate_);
+                    xd = EnvelopeAsXML(finalBinaryContent, recipientCertificate);
                 }
                 else
                 {
@@ -969,7 +840,7 @@ namespace SelviLin.Utilities.Cryptographic
                 XmlElement xde = xd.DocumentElement;
 
                 string l2 = "compress";
-                string v2 = compress_.ToString().ToLower();
+                string v2 = compress.ToString().ToLower();
 
                 if (xde.Attributes[l2] != null)
                 {
@@ -983,7 +854,7 @@ namespace SelviLin.Utilities.Cryptographic
                 }
 
                 string l3 = "sign";
-                string v3 = sign_.ToString().ToLower();
+                string v3 = sign.ToString().ToLower();
 
                 if (xde.Attributes[l3] != null)
                 {
@@ -1010,8 +881,6 @@ namespace SelviLin.Utilities.Cryptographic
         }
         protected ProcessingResult fnExtractContent(string content)
         {
-            string content_ = content;
-
             XmlDocument xdRaw;
             bool isEnveloped = false;
             bool isCompressed = false;
@@ -1020,7 +889,7 @@ namespace SelviLin.Utilities.Cryptographic
             {
                 xdRaw = new XmlDocument();
                 xdRaw.XmlResolver = null;
-                xdRaw.LoadXml(content_);
+                xdRaw.LoadXml(content);
                 isEnveloped = bool.Parse(xdRaw.DocumentElement.Attributes["encrypt"].Value);
                 isCompressed = bool.Parse(xdRaw.DocumentElement.Attributes["compress"].Value);
                 isSigned = bool.Parse(xdRaw.DocumentElement.Attributes["sign"].Value);
