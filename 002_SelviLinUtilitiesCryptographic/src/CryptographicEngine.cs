@@ -135,10 +135,10 @@ namespace SelviLin.Utilities.Cryptographic
             try
             {
                 StreamReader sr = new StreamReader(filenameInput);
-                string r1 = sr.ReadToEnd();
+                string xml = sr.ReadToEnd();
                 sr.Close();
 
-                XmlDocument xdr = PrepareAsXML(r1, sign, signerCertificate, compress, encrypt, recipientCertificate, format_);
+                XmlDocument xdr = PrepareAsXML(xml, sign, signerCertificate, compress, encrypt, recipientCertificate, format_);
                 if (xdr != null) r = xdr.OuterXml;
             }
             catch (Exception ex)
@@ -460,20 +460,18 @@ namespace SelviLin.Utilities.Cryptographic
                 }
                 catch { }
 
-                XmlDocument r1;
+                XmlDocument r;
                 if (!isXML)
                 {
-                    byte[] a = Encoding.UTF8.GetBytes(content);
-                    string fu8 = "text/utf8";
-                    r1 = SignAsXML(a, signerCertificate, fu8);
+                    r = SignAsXML(Encoding.UTF8.GetBytes(content), signerCertificate, "text/utf8");
                 }
                 else
                 {
                     if (format_ != "xml" && format_ != "binary") format_ = "text/xml";
-                    r1 = SignXML(content, signerCertificate, format_);
+                    r = SignXML(content, signerCertificate, format_);
                 }
 
-                return r1;
+                return r;
             }
             catch (Exception ex)
             {
@@ -839,31 +837,31 @@ namespace SelviLin.Utilities.Cryptographic
 
                 XmlElement xde = xd.DocumentElement;
 
-                string l2 = "compress";
-                string v2 = compress.ToString().ToLower();
+                string compressName = "compress";
+                string compressValue = compress.ToString().ToLower();
 
-                if (xde.Attributes[l2] != null)
+                if (xde.Attributes[compressName] != null)
                 {
-                    xde.Attributes[l2].Value = v2;
+                    xde.Attributes[compressName].Value = compressValue;
                 }
                 else
                 {
-                    XmlAttribute xa = xd.CreateAttribute(l2);
-                    xa.Value = v2;
+                    XmlAttribute xa = xd.CreateAttribute(compressName);
+                    xa.Value = compressValue;
                     xde.Attributes.Append(xa);
                 }
 
-                string l3 = "sign";
-                string v3 = sign.ToString().ToLower();
+                string signName = "sign";
+                string signValue = sign.ToString().ToLower();
 
-                if (xde.Attributes[l3] != null)
+                if (xde.Attributes[signName] != null)
                 {
-                    xde.Attributes[l3].Value = v3;
+                    xde.Attributes[signName].Value = signValue;
                 }
                 else
                 {
-                    XmlAttribute xa = xd.CreateAttribute(l3);
-                    xa.Value = v3;
+                    XmlAttribute xa = xd.CreateAttribute(signName);
+                    xa.Value = signValue;
                     xde.Attributes.Append(xa);
                 }
 
@@ -936,23 +934,23 @@ namespace SelviLin.Utilities.Cryptographic
 
                 string xml = System.Text.Encoding.UTF8.GetString(decompressedContentRaw);
                 string subXML = string.Empty;
-                XmlDocument xd1 = new XmlDocument();
-                xd1.XmlResolver = null;
-                xd1.LoadXml(xml);
-                bool xsigned = bool.Parse(xd1.DocumentElement.Attributes["sign"].Value);
-                string format = xd1.DocumentElement.Attributes["format"].Value;
+                XmlDocument xdContainer = new XmlDocument();
+                xdContainer.XmlResolver = null;
+                xdContainer.LoadXml(xml);
+                bool xsigned = bool.Parse(xdContainer.DocumentElement.Attributes["sign"].Value);
+                string format = xdContainer.DocumentElement.Attributes["format"].Value;
 
                 md.FILE_FORMAT = format;
 
                 if (isSigned)
                 {
-                    subXML = xd1.DocumentElement.OuterXml;
+                    subXML = xdContainer.DocumentElement.OuterXml;
                     if (!VerifySignatureXML(subXML)) throw new ApplicationException("The signature could not be verified.");
                     md.SIGNER_CERTIFICATE = fnGetSignerCertificateAsBase64(subXML);
                     md.IS_SIGNED = true;
                 }
 
-                string payload = fnGetPayload(xd1);
+                string payload = fnGetPayload(xdContainer);
 
                 byte[] contentFinal;
                 switch (format)
