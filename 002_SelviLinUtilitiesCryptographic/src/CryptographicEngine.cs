@@ -21,7 +21,7 @@ namespace SelviLin.Utilities.Cryptographic
                 {
                     if (_sw == null)
                     {
-                        _sw = new StreamWriter(string.Format(@"c:\temp\selvilin.util.cryptoEngine.log"));
+                        _sw = new StreamWriter(@"c:\temp\selvilin.util.cryptoEngine.log");
                         _sw.AutoFlush = true;
                     }
                     return _sw;
@@ -502,13 +502,13 @@ namespace SelviLin.Utilities.Cryptographic
             try
             {
                 Stream s = new MemoryStream(content);
-                Stream r = new MemoryStream();
+                MemoryStream r = new MemoryStream();
 
                 GZipStream gzs = new GZipStream(r, CompressionMode.Compress);
                 s.CopyTo(gzs);
                 gzs.Close();
 
-                return ((MemoryStream)r).ToArray();
+                return r.ToArray();
             }
             catch (Exception ex)
             {
@@ -521,11 +521,11 @@ namespace SelviLin.Utilities.Cryptographic
             try
             {
                 Stream s = new MemoryStream(content);
-                Stream r = new MemoryStream();
+                MemoryStream r = new MemoryStream();
                 GZipStream gzs = new GZipStream(s, CompressionMode.Decompress);
                 gzs.CopyTo(r);
 
-                return ((MemoryStream)r).ToArray();
+                return r.ToArray();
             }
             catch (Exception ex)
             {
@@ -548,7 +548,7 @@ namespace SelviLin.Utilities.Cryptographic
                 xmlDoc.GetElementsByTagName("X509Data")[0].ParentNode.PrependChild(xmlDoc.CreateElement("KeyName", SignedXml.XmlDsigNamespaceUrl)).InnerText = "recipient";
                 if (recipient != null && recipient.HasPrivateKey) encXml.AddKeyNameMapping("recipient", recipient.PrivateKey);
                 // Mono's CryptoConfig does not know the XML-Enc name of AES-256-CBC.
-                CryptoConfig.AddAlgorithm(typeof(RijndaelManaged), "http://www.w3.org/2001/04/xmlenc#aes256-cbc");
+                CryptoConfig.AddAlgorithm(typeof(RijndaelManaged), EncryptedXml.XmlEncAES256Url);
                 encXml.DecryptDocument();
 
                 return xmlDoc;
@@ -995,7 +995,7 @@ namespace SelviLin.Utilities.Cryptographic
         {
             try
             {
-                return (xd.SelectSingleNode("//payload") as XmlElement).InnerXml;
+                return xd.SelectSingleNode("//payload").InnerXml;
             }
             catch
             {
