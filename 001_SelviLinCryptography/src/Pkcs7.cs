@@ -27,24 +27,19 @@ namespace SelviLin.Cryptography
         {
             X509Certificate2 _Certificate2 = null;
             X509Certificate2 _Found = null;
-            string _RawData = String.Empty;
             byte[] _Bytes = null;
             X509Store _Store = null;
             X509Certificate2Collection _Repository = null;
             X509Certificate2Collection _FindedCertificates = null;
 
-            _RawData = targetCertificate;
-
             // Input that is not valid Base64 throws FormatException here, before the store is
             // opened.
-            _Bytes = Convert.FromBase64String(_RawData);
+            _Bytes = Convert.FromBase64String(targetCertificate);
             _Certificate2 = new X509Certificate2(_Bytes);
 
             try
             {
-                StoreName _Name = StoreName.My;
-                StoreLocation _Location = StoreLocation.CurrentUser;
-                _Store = new X509Store(_Name, _Location);
+                _Store = new X509Store(StoreName.My, StoreLocation.CurrentUser);
 
                 _Store.Open(OpenFlags.ReadOnly);
                 _Repository = _Store.Certificates;
@@ -137,7 +132,6 @@ namespace SelviLin.Cryptography
         {
             Stream _InData = null;
             Stream _Out = null;
-            string _RawData = String.Empty;
             X509Certificate2 _Certificate2 = null;
             X509Certificate2Collection _Recipients = null;
             string _ContentEncryptionOid = String.Empty;
@@ -147,11 +141,10 @@ namespace SelviLin.Cryptography
             {
                 _InData = inStream;
                 _Out = outStream;
-                _RawData = recipientCertificate;
 
                 // Only the recipient's public key is needed to encrypt, so no store lookup is made
                 // here.
-                _Certificate2 = new X509Certificate2(Convert.FromBase64String(_RawData));
+                _Certificate2 = new X509Certificate2(Convert.FromBase64String(recipientCertificate));
                 _Recipients = new X509Certificate2Collection();
                 _Recipients.Add(_Certificate2);
                 _ContentEncryptionOid = "1.2.840.113549.3.7";
@@ -256,7 +249,6 @@ namespace SelviLin.Cryptography
                     string signerCertificate
             )
         {
-            string _RawData = String.Empty;
             X509Certificate2 _Certificate2 = null;
             Stream _InData = null;
             Stream _Out = null;
@@ -266,9 +258,8 @@ namespace SelviLin.Cryptography
             {
                 _InData = inStream;
                 _Out = outStream;
-                _RawData = signerCertificate;
 
-                _Certificate2 = GetCertificate(_RawData);
+                _Certificate2 = GetCertificate(signerCertificate);
 
                 _SignedLargeCms = new SignedLargeCMS();
                 _SignedLargeCms.EncodeAndSign(_Certificate2, false, _InData, _Out);
