@@ -130,8 +130,6 @@ namespace SelviLin.Cryptography
                     string recipientCertificate
             )
         {
-            Stream _InData = null;
-            Stream _Out = null;
             X509Certificate2 _Certificate2 = null;
             X509Certificate2Collection _Recipients = null;
             string _ContentEncryptionOid = String.Empty;
@@ -139,9 +137,6 @@ namespace SelviLin.Cryptography
             
             try
             {
-                _InData = inStream;
-                _Out = outStream;
-
                 // Only the recipient's public key is needed to encrypt, so no store lookup is made
                 // here.
                 _Certificate2 = new X509Certificate2(Convert.FromBase64String(recipientCertificate));
@@ -155,21 +150,21 @@ namespace SelviLin.Cryptography
                 _EnvelopedLargeCms.EncryptAndEncode(
                                         _Recipients, 
                                         _ContentEncryptionOid, 
-                                        _InData, 
-                                        _Out
+                                        inStream, 
+                                        outStream
                                     );
             }
             finally
             {
                 // Both caller streams are closed here whether or not encryption succeeded.
-                if (_InData != null)
+                if (inStream != null)
                 {
-                    _InData.Close();
+                    inStream.Close();
                 }
 
-                if (_Out != null)
+                if (outStream != null)
                 {
-                    _Out.Close();
+                    outStream.Close();
                 }
 
                 if (_EnvelopedLargeCms != null)
@@ -185,18 +180,13 @@ namespace SelviLin.Cryptography
                     out string[] recipientCertificates
             )
         {
-            Stream _InData = null;
-            Stream _Out = null;
             EnvelopedLargeCMS _EnvelopedLargeCms = null;
             X509Certificate2Collection _Recipients = null;
             
             try
             {
-                _InData = inStream;
-                _Out = outStream;
-
                 _EnvelopedLargeCms = new EnvelopedLargeCMS();
-                _EnvelopedLargeCms.DecodeAndDecrypt(_InData, _Out);
+                _EnvelopedLargeCms.DecodeAndDecrypt(inStream, outStream);
 
                 // The recipients are read before the finally block disposes the object.
                 _Recipients = _EnvelopedLargeCms.Recipients;
@@ -204,14 +194,14 @@ namespace SelviLin.Cryptography
             finally
             {
                 // Both caller streams are closed here whether or not decryption succeeded.
-                if (_InData != null)
+                if (inStream != null)
                 {
-                    _InData.Close();
+                    inStream.Close();
                 }
 
-                if (_Out != null) 
+                if (outStream != null) 
                 {
-                    _Out.Close();
+                    outStream.Close();
                 }
 
                 if (_EnvelopedLargeCms != null)
@@ -250,31 +240,26 @@ namespace SelviLin.Cryptography
             )
         {
             X509Certificate2 _Certificate2 = null;
-            Stream _InData = null;
-            Stream _Out = null;
             SignedLargeCMS _SignedLargeCms = null;
 
             try
             {
-                _InData = inStream;
-                _Out = outStream;
-
                 _Certificate2 = GetCertificate(signerCertificate);
 
                 _SignedLargeCms = new SignedLargeCMS();
-                _SignedLargeCms.EncodeAndSign(_Certificate2, false, _InData, _Out);
+                _SignedLargeCms.EncodeAndSign(_Certificate2, false, inStream, outStream);
             }
             finally
             {
                 // Both caller streams are closed here whether or not signing succeeded.
-                if (_InData != null)
+                if (inStream != null)
                 {
-                    _InData.Close();
+                    inStream.Close();
                 }
 
-                if (_Out != null)
+                if (outStream != null)
                 {
-                    _Out.Close();
+                    outStream.Close();
                 }
 
                 if (_SignedLargeCms != null)
@@ -290,20 +275,16 @@ namespace SelviLin.Cryptography
                     out string[] signerCertificates
             )
         {
-            Stream _InData = null;
-            Stream _Out = null;
             X509Certificate2Collection _Certificates = null;
             SignedLargeCMS _SignedLargeCms = null;
             
             try
             {
-                _InData = inStream;
-                _Out = outStream;
                 // Decode writes the content to outStream before CheckSignature runs. If the check
                 // throws, unverified content is already written and the streams are still closed
                 // by the finally block.
                 _SignedLargeCms = new SignedLargeCMS();
-                _SignedLargeCms.Decode(null, _InData, _Out);
+                _SignedLargeCms.Decode(null, inStream, outStream);
                 // The signer certificates are taken before Dispose, because the object cannot be
                 // read afterwards.
                 _Certificates = _SignedLargeCms.SignerCertificates;
@@ -312,14 +293,14 @@ namespace SelviLin.Cryptography
             }
             finally
             {
-                if (_InData != null)
+                if (inStream != null)
                 {
-                    _InData.Close();
+                    inStream.Close();
                 }
 
-                if (_Out != null)
+                if (outStream != null)
                 {
-                    _Out.Close();
+                    outStream.Close();
                 }
 
                 if (_SignedLargeCms != null)
